@@ -33,3 +33,15 @@ Public Class IntraSellDB
     End Sub
 
 End Class
+
+Public Class IntraSellVars
+    Inherits IntraSellDB
+End Class
+
+Public Class IntraSellDictionary
+    Inherits IntraSellDB
+End Class
+
+Public Class IntraSellPreise
+    Inherits IntraSellDB
+End Class

@@ -347,7 +347,7 @@ Public Module ModuleArtikel
 
         Dim dt As DataTable = OpenRecordsetInMemory(sql)
 
-        Dim result As New Text.StringBuilder
+        Dim result As New StringBuilder
         For Each dr As DataRow In dt.Rows
             result.Append(dr.Item("Name") & ";")
         Next
