@@ -261,6 +261,8 @@ Public Class IntraSellVorgang
             If dt1.Rows.Count > 0 Then
                 KundenNr = dt1.Rows(0)("Kundnr")
             Else
+                ' The transaction begun above ends here too, or CurrentDB would stay inside it.
+                If benutzeTransaktion Then trans.Rollback()
                 Return 0
             End If
 
