@@ -34,17 +34,20 @@ Public Module FunctionsDB
 
     ''' <summary>
     ''' Runs the work on the command's own connection, or on CurrentDB when it brings none. A
-    ''' connection that was closed is opened for the work and closed again afterwards.
+    ''' connection that was closed is opened for the work and closed again afterwards. The command
+    ''' keeps its own text (ModuleTableCache names its cache entries by it).
     ''' </summary>
     Private Function Run(Of T)(cmd As MySqlCommand, work As Func(Of MySqlCommand, T)) As T
         If cmd.Connection Is Nothing Then cmd.Connection = CurrentDB
-        cmd.CommandText = MySQLText(cmd.CommandText)
+        Dim sql = cmd.CommandText
+        cmd.CommandText = MySQLText(sql)
         Dim opened = cmd.Connection.State <> ConnectionState.Open
         If opened Then cmd.Connection.Open()
         Try
             Return work(cmd)
         Finally
             If opened Then cmd.Connection.Close()
+            cmd.CommandText = sql
         End Try
     End Function
 

@@ -27,21 +27,21 @@ Namespace Global.IntraSell_EF
 
     <Table("ofMitarbeiter")>
     Public Class Mitarbeiter
-        <Key, DatabaseGenerated(DatabaseGeneratedOption.None)>
+        <Key>
         Public Property IDNR As Integer
         Public Property Name As String
     End Class
 
     <Table("grArtikel")>
     Public Class Artikel
-        <Key, DatabaseGenerated(DatabaseGeneratedOption.None)>
+        <Key>
         Public Property ArtNr As Integer
         Public Property Bezeichnung As String
     End Class
 
     <Table("buchVorgang")>
     Public Class Vorgang
-        <Key, Column(Order:=0), DatabaseGenerated(DatabaseGeneratedOption.None)>
+        <Key, Column(Order:=0)>
         Public Property Nummer As Integer
         <Key, Column(Order:=1)>
         Public Property Typ As String

@@ -44,9 +44,9 @@ Public Class ModuleTests
 
     <Fact> Sub TableCacheKeepsTablesUntilInvalidated()
         RunSQL("insert into ofVars (VarName, VarValue) values ('CACHE_TEST', 'a')")
-        Dim cmd As New MySql.Data.MySqlClient.MySqlCommand("select VarValue from ofVars where VarName=@Name")
+        Dim cmd As New MySql.Data.MySqlClient.MySqlCommand("select [VarValue] from ofVars where VarName=@Name")
         cmd.Parameters.AddWithValue("Name", "CACHE_TEST")
-        Assert.Equal("select VarValue from ofVars where VarName=@Name|Name=CACHE_TEST", GetCacheName(cmd))
+        Assert.Equal("select [VarValue] from ofVars where VarName=@Name|Name=CACHE_TEST", GetCacheName(cmd))
         Dim first = TryGetFromCache(cmd)
         RunSQL("update ofVars set VarValue='b' where VarName='CACHE_TEST'")
         Assert.Same(first, TryGetFromCache(cmd))

@@ -3,10 +3,6 @@ Public Class VorgangTests
         TestDB.Connect()
     End Sub
 
-    Private Function Feld(sql As String) As Object
-        Return FirstRow(sql)
-    End Function
-
     <Fact> Sub EigenschaftenAreStoredAndRead()
         Conn.vorgang.AddVorgangEigenschaft("AU", 11, "Tisch", "7")
         Conn.vorgang.SetVorgangEigenschaft("AU", 11, New String("x"c, 60), "lang")
@@ -23,10 +19,10 @@ Public Class VorgangTests
         Conn.vorgang.SetVorgangZustellzeit("AU", 12, #2026-03-01 12:05:00#)
         Conn.vorgang.SetVorgangZustellzeitBestaetigt("AU", 12, "12:10")
         Conn.vorgang.SetVorgangZustellzeitBestaetigt("AU", 12, New String("9"c, 50))
-        Assert.Equal(#2026-03-01 10:30:00#, Feld("select Datum from buchVorgang where Nummer=12"))
-        Assert.Equal("KUECHE", Feld("select Status from buchVorgang where Nummer=12"))
-        Assert.Equal("01.03.2026 12:05:00", Feld("select Zustellzeit from buchVorgang where Nummer=12"))
-        Assert.Equal("12:10", Feld("select ZustellzeitBestaetigt from buchVorgang where Nummer=12"))
+        Assert.Equal(#2026-03-01 10:30:00#, FirstRow("select Datum from buchVorgang where Nummer=12"))
+        Assert.Equal("KUECHE", FirstRow("select Status from buchVorgang where Nummer=12"))
+        Assert.Equal("01.03.2026 12:05:00", FirstRow("select Zustellzeit from buchVorgang where Nummer=12"))
+        Assert.Equal("12:10", FirstRow("select ZustellzeitBestaetigt from buchVorgang where Nummer=12"))
     End Sub
 
     <Fact> Sub SetSummeVorgangTotalsTheLines()
@@ -34,10 +30,10 @@ Public Class VorgangTests
         RunSQL("insert into `buchVorgang-Artikel` (Nummer, Typ, Stk, Preis_Brutto, MWSTSatz) values (13, 'AR', 2, 11.90, 19), (13, 'AR', 1, 11, 10)")
         Conn.vorgang.SetSummeVorgang("AR", 13)
         Conn.vorgang.SetSummeVorgang("AR", 14)
-        Assert.Equal(30D, CDec(Feld("select Summe from buchVorgang where Nummer=13")))
-        Assert.Equal(34.8D, CDec(Feld("select SummeBrutto from buchVorgang where Nummer=13")))
-        Assert.Equal(4.8D, CDec(Feld("select SummeMWST from buchVorgang where Nummer=13")))
-        Assert.Equal(0D, CDec(Feld("select Summe from buchVorgang where Nummer=14")))
+        Assert.Equal(30D, CDec(FirstRow("select Summe from buchVorgang where Nummer=13")))
+        Assert.Equal(34.8D, CDec(FirstRow("select SummeBrutto from buchVorgang where Nummer=13")))
+        Assert.Equal(4.8D, CDec(FirstRow("select SummeMWST from buchVorgang where Nummer=13")))
+        Assert.Equal(0D, CDec(FirstRow("select Summe from buchVorgang where Nummer=14")))
     End Sub
 
     <Fact> Sub ConvertFromToMakesACancellationCopy()
@@ -49,12 +45,12 @@ Public Class VorgangTests
         SetVarValue("letzteGutschriftNummer", "50")
         Conn.vorgang.ConvertFromToCheck("AR", "GU", 15)
         Assert.Equal(50, Conn.vorgang.ConvertFromTo("AR", "GU", 15, 401, True))
-        Assert.Equal(-10D, CDec(Feld("select Summe from buchVorgang where Typ='GU' and Nummer=50")))
-        Assert.Equal("AR15", Feld("select Woher from buchVorgang where Typ='GU' and Nummer=50"))
-        Assert.Equal(3, Feld("select MandantNr from buchVorgang where Typ='GU' and Nummer=50"))
-        Assert.Equal(9, Feld("select KundNr2 from buchVorgang where Typ='GU' and Nummer=50"))
-        Assert.Equal("GU50", Feld("select Wohin from buchVorgang where Typ='AR' and Nummer=15"))
-        Assert.Equal(-3D, CDec(Feld("select Stk from `buchVorgang-Artikel` where Typ='GU' and Nummer=50")))
+        Assert.Equal(-10D, CDec(FirstRow("select Summe from buchVorgang where Typ='GU' and Nummer=50")))
+        Assert.Equal("AR15", FirstRow("select Woher from buchVorgang where Typ='GU' and Nummer=50"))
+        Assert.Equal(3, FirstRow("select MandantNr from buchVorgang where Typ='GU' and Nummer=50"))
+        Assert.Equal(9, FirstRow("select KundNr2 from buchVorgang where Typ='GU' and Nummer=50"))
+        Assert.Equal("GU50", FirstRow("select Wohin from buchVorgang where Typ='AR' and Nummer=15"))
+        Assert.Equal(-3D, CDec(FirstRow("select Stk from `buchVorgang-Artikel` where Typ='GU' and Nummer=50")))
         Assert.Equal("5", Conn.vorgang.GetVorgangEigenschaft("GU", 50, "Tisch"))
         Assert.Null(Conn.vorgang.GetVorgangEigenschaft("GU", 50, "STORNO"))
         Dim ex = Assert.Throws(Of Exception)(Sub() Conn.vorgang.ConvertFromToCheck("AR", "GU", 15))
@@ -67,10 +63,10 @@ Public Class VorgangTests
         RunSQL("insert into `buchVorgang-Artikel` (Nummer, Typ, ArtNr, Stk, Preis_Netto, EKpreis) values (16, 'AU', 1, 2, 9, 6)")
         SetVarValue("letzteLieferantAuftragNummer", "70")
         Assert.Equal(70, Conn.vorgang.ConvertFromTo("AU", "LAU", 16, 77, True, True, False))
-        Assert.Equal(77, Feld("select LieferantNr from buchVorgang where Typ='LAU' and Nummer=70"))
-        Assert.True(IsDBNull(Feld("select KundNr2 from buchVorgang where Typ='LAU' and Nummer=70")))
-        Assert.Equal(6D, CDec(Feld("select Preis_Netto from `buchVorgang-Artikel` where Typ='LAU' and Nummer=70")))
-        Assert.Equal(2D, CDec(Feld("select Stk from `buchVorgang-Artikel` where Typ='LAU' and Nummer=70")))
+        Assert.Equal(77, FirstRow("select LieferantNr from buchVorgang where Typ='LAU' and Nummer=70"))
+        Assert.True(IsDBNull(FirstRow("select KundNr2 from buchVorgang where Typ='LAU' and Nummer=70")))
+        Assert.Equal(6D, CDec(FirstRow("select Preis_Netto from `buchVorgang-Artikel` where Typ='LAU' and Nummer=70")))
+        Assert.Equal(2D, CDec(FirstRow("select Stk from `buchVorgang-Artikel` where Typ='LAU' and Nummer=70")))
     End Sub
 
     <Fact> Sub GetNewVorgangNummerUsesRangeOrCounter()
