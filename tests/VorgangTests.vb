@@ -56,6 +56,9 @@ Public Class VorgangTests
         Dim ex = Assert.Throws(Of Exception)(Sub() Conn.vorgang.ConvertFromToCheck("AR", "GU", 15))
         Assert.Contains("GU-50", ex.Message)
         Assert.Equal(0, Conn.vorgang.ConvertFromTo("AR", "GU", 999, 401, True))
+        SetVarValue("NACH_LEERER_KOPIE", "1")
+        Dim seen = New MySql.Data.MySqlClient.MySqlCommand("select VarValue from ofVars where VarName='NACH_LEERER_KOPIE'")
+        Assert.Equal(1, OpenRecordsetInMemoryWithNewConnection(seen).Rows.Count)
     End Sub
 
     <Fact> Sub ConvertFromToIntoLAUTakesPurchasePrices()
