@@ -101,10 +101,7 @@ Public Module FunctionsDB
     End Function
 
     Public Function ExistsVarValue(name As String) As Boolean
-        If varCache.ContainsKey(name) Then Return True
-        Dim cmd As New MySqlCommand("select count(*) from ofVars where VarName=@VarName")
-        cmd.Parameters.AddWithValue("VarName", name)
-        Return CInt(FirstRow(cmd)) > 0
+        Return VarValue(name) IsNot Nothing
     End Function
 
     ''' <summary>

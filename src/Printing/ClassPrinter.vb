@@ -25,6 +25,10 @@ Public Class ClassPrinter
     Private Const ESC As String = ChrW(27)
     Private Const GS As String = ChrW(29)
     ''' <summary>
+    ''' Latin-1: one byte a character, as the printer takes the text.
+    ''' </summary>
+    Private Shared ReadOnly OneByteEncoding As Encoding = Encoding.GetEncoding(28591)
+    ''' <summary>
     ''' Feeds the paper past the cutter and cuts it.
     ''' </summary>
     Public Const Tear As String = GS & "VB" & ChrW(0)
@@ -79,7 +83,7 @@ Public Class ClassPrinter
     ''' Writes the slip text into the file, one byte a character.
     ''' </summary>
     Public Sub WriteFile(ByVal fileName$, ByVal text$)
-        File.WriteAllBytes(fileName, Encoding.GetEncoding(28591).GetBytes(text))
+        File.WriteAllBytes(fileName, OneByteEncoding.GetBytes(text))
     End Sub
 
     ''' <summary>
@@ -90,7 +94,7 @@ Public Class ClassPrinter
     End Sub
 
     Public Sub OpenKassa()
-        SendToPort(Encoding.GetEncoding(28591).GetBytes(OPEN_CASSA), PRINTER_PORT)
+        SendToPort(OneByteEncoding.GetBytes(OPEN_CASSA), PRINTER_PORT)
     End Sub
 
     Private Shared Sub SendToPort(ByVal data As Byte(), ByVal port$)
