@@ -80,8 +80,8 @@ Public Class IntraSellKunden
             End If
         End If
     End Sub
-    Shared Function GetPLZ(Land As Integer, Ort As String, PLZ As String)
-        ValidierePLZ(Land, PLZ)
+    Shared Function GetPLZ(Land As Integer, Ort As String, PLZ As String, Optional ValidePLZ As Boolean = True)
+        If ValidePLZ Then ValidierePLZ(Land, PLZ)
         ' Quotes are stripped the same way as in GetPLZCreateIfNeeded, so lookups match the stored
         ' Ort.
         Ort = Replace(Ort, "'", "")
@@ -109,18 +109,15 @@ Public Class IntraSellKunden
         End If
     End Sub
 
-    Shared Function GetPLZCreateIfNeeded(Land As Integer, Ort As String, PLZ As String, Optional ValidePLZ As Boolean = True) As String
-        If ValidePLZ Then ValidierePLZ(Land, PLZ)
-        ' Three arguments resolve to the overload without the optional parameter, so this does not
-        ' call itself.
-        Return GetPLZCreateIfNeeded(Land, Ort, PLZ)
-    End Function
     Shared Function GetPLZCreateIfNeeded(Land As Integer, Ort As String, PLZ As String) As String
+        Return GetPLZCreateIfNeeded(Land, Ort, PLZ, True)
+    End Function
+    Shared Function GetPLZCreateIfNeeded(Land As Integer, Ort As String, PLZ As String, ValidePLZ As Boolean) As String
         'Inserts a New PLZ if needed And returns the IDNr
         Ort = Replace(Ort, "'", "")
         Ort = Replace(Ort, Chr(34), "")
         PLZ = Left(PLZ, 16)
-        Dim ret = GetPLZ(Land, Ort, PLZ)
+        Dim ret = GetPLZ(Land, Ort, PLZ, ValidePLZ)
         Dim newTxt As String
         Dim NewIdNr As String
         If ret Is Nothing Then
@@ -155,7 +152,7 @@ Public Class IntraSellKunden
             RunSQL(newTxt)
             ' Read back because the new IDNR is only known after the insert when the database
             ' assigns it.
-            NewIdNr = GetPLZ(Land, Ort, PLZ)
+            NewIdNr = GetPLZ(Land, Ort, PLZ, ValidePLZ)
         Else
             Return ret
         End If

@@ -32,6 +32,8 @@ Public Class KundenTests
         Assert.Equal("A 1010", IntraSellKunden.GetPLZCreateIfNeeded(43, "Wien", "1010"))
         Assert.Equal("A 1010", IntraSellKunden.GetPLZ(43, "Wien", "1010"))
         Assert.Equal("A 10101", IntraSellKunden.GetPLZCreateIfNeeded(43, "Wien 1", "1010"))
+        Assert.Throws(Of Exception)(Function() IntraSellKunden.GetPLZCreateIfNeeded(43, "Wien", "10100"))
+        Assert.Equal("A 10100", IntraSellKunden.GetPLZCreateIfNeeded(43, "Wien", "10100", False))
     End Sub
 
     <Fact> Sub GetKundenDatenGivesTheFieldOrEmpty()
