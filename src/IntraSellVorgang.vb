@@ -303,14 +303,14 @@ Public Class IntraSellVorgang
 
             RunSQLVorgang(sql, VorgangTypVon, VorgangTypNach, strVorher, strWohin)
 
-            ' Into LAU, Preis_Netto takes the source EKpreis, and Preis_Brutto, MWST and EKpreis
-            ' are negated too. For other targets only Stk is negated, e.g. 3 becomes -3.
+            ' Into LAU, Preis_Netto takes the source EKpreis. Only Stk is negated, e.g. 3 becomes
+            ' -3, so the line totals follow the negated header.
             If VorgangTypNach = "LAU" AndAlso Not VorgangTypVon = "LAU" Then
                 sql = "INSERT INTO [buchVorgang-Artikel]" &
                 " ( Nummer, Typ, ArtNR, Preis_Netto, Stk, Preis_Brutto, MWST, MWSTSatz, " &
                 "ArtikelIdentifikation, EKpreis, LieferantNr, Bezeichnung, Packung, Herkunft, Incoterm,  Spezifikation, Referenz )" &
-                "  SELECT " & NewVorgangNummer & ", @TypNach, ArtNR, EKpreis, " & strVorzeichen & "Stk, " & strVorzeichen & "Preis_Brutto, " & strVorzeichen & "MWST, MWSTSatz, " &
-                "ArtikelIdentifikation, " & strVorzeichen & "EKpreis, LieferantNr, Bezeichnung, Packung, herkunft, Incoterm,  Spezifikation, Referenz " &
+                "  SELECT " & NewVorgangNummer & ", @TypNach, ArtNR, EKpreis, " & strVorzeichen & "Stk, Preis_Brutto, MWST, MWSTSatz, " &
+                "ArtikelIdentifikation, EKpreis, LieferantNr, Bezeichnung, Packung, herkunft, Incoterm,  Spezifikation, Referenz " &
                 "   FROM [buchVorgang-Artikel]" &
                 " WHERE  Nummer=" & VorgangNummerVon & " and Typ=@TypVon"
 
@@ -370,7 +370,8 @@ Public Class IntraSellVorgang
                 MsgBox("Die Transaktion wurde storniert!" & Err.Description, vbCritical)
 
             End If
-            If benutzeTransaktion Then
+            ' trans is still Nothing when reopening or beginning the transaction failed.
+            If trans IsNot Nothing Then
                 trans.Rollback()
             End If
 

@@ -64,12 +64,15 @@ Public Class VorgangTests
     <Fact> Sub ConvertFromToIntoLAUTakesPurchasePrices()
         RunSQL("insert into buchVorgang (Nummer, Typ, KundNr, KundNr2) values (16, 'AU', 402, 8)")
         RunSQL("insert into `buchVorgang-Artikel` (Nummer, Typ, ArtNr, Stk, Preis_Netto, EKpreis) values (16, 'AU', 1, 2, 9, 6)")
+        RunSQL("update `buchVorgang-Artikel` set Preis_Brutto=10.8 where Typ='AU' and Nummer=16")
         SetVarValue("letzteLieferantAuftragNummer", "70")
         Assert.Equal(70, Conn.vorgang.ConvertFromTo("AU", "LAU", 16, 77, True, True, False))
         Assert.Equal(77, FirstRow("select LieferantNr from buchVorgang where Typ='LAU' and Nummer=70"))
         Assert.True(IsDBNull(FirstRow("select KundNr2 from buchVorgang where Typ='LAU' and Nummer=70")))
         Assert.Equal(6D, CDec(FirstRow("select Preis_Netto from `buchVorgang-Artikel` where Typ='LAU' and Nummer=70")))
         Assert.Equal(2D, CDec(FirstRow("select Stk from `buchVorgang-Artikel` where Typ='LAU' and Nummer=70")))
+        Assert.Equal(71, Conn.vorgang.ConvertFromTo("AU", "LAU", 16, 77, True))
+        Assert.Equal(-21.6D, CDec(FirstRow("select sum(Stk*Preis_Brutto) from `buchVorgang-Artikel` where Typ='LAU' and Nummer=71")))
     End Sub
 
     <Fact> Sub GetNewVorgangNummerUsesRangeOrCounter()
