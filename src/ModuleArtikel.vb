@@ -167,10 +167,10 @@ Public Module ModuleArtikel
             If ArtikelGewichtDict.ContainsKey(ArtNr) Then
                 Result = ArtikelGewichtDict.Item(ArtNr)
             Else
-                ' An unknown ArtNr yields "n/a", and a DBNull SetArtikel cannot be cast to
-                ' Boolean. Both throw here and end as 0, which is not cached, so the next call
-                ' tries again.
-                Dim IstSetArt As Boolean = ArtikelColumn(ArtNr, "SetArtikel")
+                ' An unknown ArtNr yields "n/a", which cannot be cast to Boolean. It throws here
+                ' and ends as 0, which is not cached, so the next call tries again. A NULL
+                ' SetArtikel counts as no set.
+                Dim IstSetArt As Boolean = NVL(ArtikelColumn(ArtNr, "SetArtikel"), False)
 
                 Dim ErrechnetesGewicht As Decimal = 0
                 If IstSetArt Then
@@ -254,7 +254,10 @@ Public Module ModuleArtikel
                     Directory.CreateDirectory(GetARTIKEL_BILDER_VERZEICHNIS)
                 End If
                 Dim picFileName As String = GetARTIKEL_BILDER_VERZEICHNIS() & ArtNr & Path.GetExtension(photo)
-                ' The new file replaces only a file with the same extension.
+                ' The new file replaces only a file with the same extension. The cached bitmap
+                ' holds that file open, so it is released first and ArtikelBild loads the new one.
+                If ArtikelBilderCache.ContainsKey(ArtNr) AndAlso ArtikelBilderCache(ArtNr) IsNot Nothing Then ArtikelBilderCache(ArtNr).Dispose()
+                ArtikelBilderCache.Remove(ArtNr)
                 File.Delete(picFileName)
                 File.Copy(photo, picFileName)
 
@@ -280,7 +283,7 @@ Public Module ModuleArtikel
             Dim dlg As New OpenFileDialog
             dlg.Filter = "all files (*.*)|*.*|jpg files (*.jpg)|*.jpg|png files (*.png)|*.png"
             dlg.Title = "Bitte Produkt Bild wählen"
-            dlg.ShowDialog()
+            If dlg.ShowDialog() <> DialogResult.OK Then Exit Sub
 
             Dim photo As String = dlg.FileName.ToString
             Dim artnr As Integer = 0
@@ -293,8 +296,6 @@ Public Module ModuleArtikel
                 Exit Sub
             End Try
 
-            ' A cancelled dialog leaves FileName empty, and BildLaden then returns Nothing, which
-            ' lands in Picture.
             artikelRow.Picture = BildLaden(artnr, photo, PictureBoxProduktBild)
         Catch ex As Exception
             HandleAppError(ex)
@@ -540,8 +541,9 @@ Public Module ModuleArtikel
 
     Public Sub ArtikelUmstellenAuf5ProzentMWST()
         Try
-            ' The backup keeps the rates the 10 percent switch restores. If the table already
-            ' exists, creation fails, the older backup stays, and the update below runs anyway.
+            ' The backup keeps the rates the 10 percent switch restores. A backup from an earlier
+            ' switch is dropped first; while 5 percent is active, the backup stays and creation fails.
+            If Not VarValue_DefaultBool("REG_KASSE_MWST_5_PROZENT_AKTIV", False) Then RunSQL("DROP TABLE IF EXISTS grArtikel_vor_mwst5")
             RunSQL("CREATE TABLE grArtikel_vor_mwst5 AS SELECT * FROM grartikel;")
         Catch ex As Exception
             HandleAppError(ex, , True)

@@ -74,6 +74,12 @@ Public Class ArtikelTests
         Dim shown As New PictureBox
         ArtikelBild(5, shown)
         Assert.Equal(3, shown.BackgroundImage.Width)
+        Using bmp As New Bitmap(4, 2)
+            bmp.Save(source, Imaging.ImageFormat.Png)
+        End Using
+        BildLaden(5, source, box)
+        ArtikelBild(5, shown)
+        Assert.Equal(4, shown.BackgroundImage.Width)
         ArtikelBild(1, shown)
         Assert.Null(shown.BackgroundImage)
     End Sub
@@ -114,6 +120,11 @@ Public Class ArtikelTests
         Assert.Equal(20D, CDec(FirstRow("select MWST from grArtikel where ArtNr=2")))
         Assert.Equal(10D, CDec(FirstRow("select PreisATS from grArtikel where ArtNr=2")))
         Assert.False(VarValue_DefaultBool("REG_KASSE_MWST_5_PROZENT_AKTIV", True))
+        RunSQL("update grArtikel set MWST=13 where ArtNr=2")
+        ArtikelUmstellenAuf5ProzentMWST()
+        ArtikelUmstellenAuf5ProzentMWST()
+        ArtikelUmstellenAuf10ProzentMWST()
+        Assert.Equal(13D, CDec(FirstRow("select MWST from grArtikel where ArtNr=2")))
     End Sub
 
     <Fact> Sub DescriptionsKeepTheLatest()
