@@ -44,6 +44,8 @@ Public Class Ziffernblock
 
         Dim s As Button = sender
         Debug.Print("Button1_Click " & s.Text)
+        ' A second comma would make the entry unconvertible, so it is not added.
+        If s Is ButtonKomma AndAlso Amount.Contains(s.Text) Then Return
         Amount &= s.Text
 
         If MinusAktiv Then
@@ -94,7 +96,7 @@ Public Class Ziffernblock
     End Sub
     Public Sub ResetAmount()
         Amount = ""
-
+        LabelEingabe.Text = Amount
     End Sub
     Public Sub Reset()
         Me.ResetAmount()
@@ -107,6 +109,8 @@ Public Class Ziffernblock
             ButtonMinus.BackColor = Color.Red
         Else
             ButtonMinus.BackColor = Button0.BackColor
+            ' The sign a digit added while minus was on goes with it.
+            Amount = Amount.Replace("-", "")
         End If
     End Sub
     Private Sub Button0_PreviewKeyDown(sender As Object, e As PreviewKeyDownEventArgs) Handles MyBase.PreviewKeyDown, ButtonKomma.PreviewKeyDown, Button00.PreviewKeyDown, Button0.PreviewKeyDown, Button9.PreviewKeyDown, Button8.PreviewKeyDown, Button7.PreviewKeyDown, Button6.PreviewKeyDown, Button5.PreviewKeyDown, Button4.PreviewKeyDown, Button3.PreviewKeyDown, Button2.PreviewKeyDown, Button1.PreviewKeyDown, ButtonOK.PreviewKeyDown, ButtonMinus.PreviewKeyDown, ButtonCL.PreviewKeyDown
@@ -149,7 +153,8 @@ Public Class Ziffernblock
             ElseIf e.KeyCode = Keys.Enter Or e.KeyCode = Keys.Return Then
                 b = Me.ButtonOK
                 Me.ButtonOk_Click(b, Nothing)
-                EnterKeyPressed = True
+                ' Only a focused digit button also gets a Click from Enter.
+                EnterKeyPressed = sender IsNot ButtonOK AndAlso sender IsNot ButtonCL AndAlso sender IsNot ButtonMinus AndAlso sender IsNot Me
                 Return
             ElseIf e.KeyCode = Keys.Back Or e.KeyCode = Keys.Escape Then
                 b = Me.ButtonCL

@@ -64,6 +64,8 @@ Public Class ZiffernblockTests
         Klick("ButtonCL")
         Assert.Equal({0D}, changed)
         Assert.Equal(1, cleared)
+        Klick("Button7", "ButtonMinus", "ButtonOK")
+        Assert.Equal({0D, 7D}, changed)
         pad.Reset()
         Klick("Button7")
         Assert.Equal("7", pad.Amount)
