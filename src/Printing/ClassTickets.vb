@@ -96,8 +96,7 @@ Public Class ClassTickets
         toPrint += "------------------------------------------" & vbCrLf
         toPrint += t("Nr. Tip      Quote    Stake     Win Amt.  ", 0) & LF
         toPrint += "------------------------------------------" & vbCrLf
-        toPrint += SqlToText("select right(' ' & TIDTip,2) &  '  ' & Dog1 & '-' & Dog2 & ' ' & right('     ' & format(Quote,'0.0') ,7) & ' ' & right('     ' & format(Stake,'0.00') ,7)  & ' ' & right('     ' & format(AmountIfWins,'0.00') ,7) from locWinningTip where TID='" & SqlQuote(TID) & "'", 50)
-        toPrint = toPrint.Replace("-0", "  ")
+        toPrint += SqlToText("select right(' ' & TIDTip,2) &  '  ' & Dog1 & '-' & Dog2 & ' ' & right('     ' & format(Quote,'0.0') ,7) & ' ' & right('     ' & format(Stake,'0.00') ,7)  & ' ' & right('     ' & format(AmountIfWins,'0.00') ,7) from locWinningTip where TID='" & SqlQuote(TID) & "'", 50).Replace("-0", "  ")
         toPrint += "------------------------------------------" & vbCrLf
         toPrint += t("Total payment: ", 0) & " " + SqlToText("select format(sum(AmountIfWins),'0.00')  from locWinningTicket where TID='" & SqlQuote(TID) & "'", 50)
         toPrint += "------------------------------------------" & vbCrLf
