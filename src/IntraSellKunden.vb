@@ -124,12 +124,12 @@ Public Class IntraSellKunden
             If VarValue_DefaultBool("PLZ_IDNR_AUTONUMBER", False) = False Then
                 'IDNr ist eine Frei vergebbare Nummer. Bevorzugure Lösungsvariante
                 'Wenn die Vorwahl aufgelullt werden soll, kann man das in Optionen - Länder machen
-                Dim LandPrafix As String = ""
+                Dim LandPraefix As String = ""
                 Try
-                    LandPrafix = FirstRow($"select PLZPraefix from grLand where IDNR={Land}")
+                    LandPraefix = FirstRow($"select PLZPraefix from grLand where IDNR={Land}")
                 Catch ex As Exception
                     ' If the grLand query fails, the country number itself becomes the prefix.
-                    LandPrafix = Land
+                    LandPraefix = Land
                 End Try
                 Dim cntCmd = New MySqlCommand("select count(Idnr) as cnt FROM grPLZ where PLZ=@PLZ AND Land=@Land")
                 cntCmd.Parameters.AddWithValue("PLZ", PLZ)
@@ -137,10 +137,10 @@ Public Class IntraSellKunden
                 Dim cnt As String = FirstRow(cntCmd)
                 ' Appends the count of existing entries with this PLZ, e.g. prefix "A", PLZ
                 ' "1010": none gives "A 1010", two give "A 10102".
-                Dim newPlzIdNr As String = LandPrafix & " " & PLZ
+                Dim newPlzIdNr As String = LandPraefix & " " & PLZ
                 If IsNumeric(cnt) Then
                     If cnt = "0" Then cnt = ""
-                    newPlzIdNr = LandPrafix & " " & PLZ & CStr(cnt)
+                    newPlzIdNr = LandPraefix & " " & PLZ & CStr(cnt)
                 End If
                 newTxt = String.Format("INSERT INTO grPLZ (IDNR, PLZ , Ort, Land) values ('{0}', '{1}', '{2}', {3})", MySqlHelper.EscapeString(newPlzIdNr), MySqlHelper.EscapeString(PLZ), MySqlHelper.EscapeString(Ort), Land)
             Else
@@ -160,12 +160,12 @@ Public Class IntraSellKunden
     End Function
 
     Shared Function GetKundenDaten(KundNr As Integer, feld As String) As String
-        Dim di As Object
+        Dim wert As Object
         Dim sql = $"Select {feld} from ofAdressen where idnr={KundNr}"
-        di = FirstRow(sql)
+        wert = FirstRow(sql)
         ' A null field value is returned as an empty string.
-        If FunctionsDB.IsNull(di) Then Return ""
-        Return di
+        If FunctionsDB.IsNull(wert) Then Return ""
+        Return wert
     End Function
 
     Function GetNewKundenNummer(Gruppe As String) As Integer

@@ -186,10 +186,10 @@ Public Class IntraSellVorgang
 
         ' Key order is number first, then type. Find returns Nothing when no row exists, and the
         ' next line then throws.
-        Dim x = IntraSellContext.Vorgaenge.Find(VorgangNummer, VorgangTyp)
-        x.Summe = Summe
-        x.SummeBrutto = SummeBrutto
-        x.SummeMWST = SummeMWST
+        Dim vorgang = IntraSellContext.Vorgaenge.Find(VorgangNummer, VorgangTyp)
+        vorgang.Summe = Summe
+        vorgang.SummeBrutto = SummeBrutto
+        vorgang.SummeMWST = SummeMWST
         IntraSellContext.SaveChanges()
 
 
@@ -214,21 +214,21 @@ Public Class IntraSellVorgang
         RunSQL(cmd)
     End Sub
     Public Sub ConvertFromToCheck(ByVal VorgangTypVon As String, ByVal VorgangTypNach As String, ByVal VorgangNummerVon As Integer)
-        Dim strNachher As String
+        Dim strVorher As String
         ' The origin marker is type followed by number, e.g. "AU" and 1234 give "AU1234".
         ' ConvertFromTo writes this into Woher.
-        strNachher = VorgangTypVon & CStr(VorgangNummerVon)
+        strVorher = VorgangTypVon & CStr(VorgangNummerVon)
 
         Dim sql = "SELECT Nummer FROM buchVorgang WHERE Typ=@Typ and woher=@Woher"
         Dim cmd As New MySql.Data.MySqlClient.MySqlCommand(sql)
         cmd.Parameters.AddWithValue("Typ", VorgangTypNach)
-        cmd.Parameters.AddWithValue("Woher", strNachher)
-        Dim dd = FirstRow(cmd)
+        cmd.Parameters.AddWithValue("Woher", strVorher)
+        Dim nummer = FirstRow(cmd)
         ' An empty result is not numeric, so only an existing copy of the same target type raises
         ' the exception.
-        If IsNumeric(dd) Then
+        If IsNumeric(nummer) Then
             Dim strErr As String
-            strErr = $"Vorgang bereits konvertiert nach Vorgang {VorgangTypNach}-{dd}"
+            strErr = $"Vorgang bereits konvertiert nach Vorgang {VorgangTypNach}-{nummer}"
             Throw New Exception(strErr)
         End If
     End Sub
@@ -420,10 +420,10 @@ Public Class IntraSellVorgang
     End Function
 
     Public Function GetDruckForType(Typ As String) As String
-        Dim dd As String
-        dd = "select Druckbezeichnung from buchVorgangTyp" _
+        Dim sql As String
+        sql = "select Druckbezeichnung from buchVorgangTyp" _
             & " where Typ=@Typ"
-        Dim cmd As New MySql.Data.MySqlClient.MySqlCommand(dd)
+        Dim cmd As New MySql.Data.MySqlClient.MySqlCommand(sql)
         cmd.Parameters.AddWithValue("Typ", Typ)
         Return FirstRow(cmd)
     End Function

@@ -358,7 +358,7 @@ Public Module ModuleArtikel
     End Function
 
     Public Function ArtikelFarbe(ArtNr As Integer) As Color
-        Dim barbe As Color
+        Dim farbe As Color
         Try
             If ArtikelFarbeDictionary.ContainsKey(ArtNr) Then
                 Return ArtikelFarbeDictionary.Item(ArtNr)
@@ -370,34 +370,34 @@ Public Module ModuleArtikel
 
 
                 Dim style = FirstRow(cmd)
-                barbe = FarbeVonStylesheet(style)
+                farbe = FarbeVonStylesheet(style)
 
                 cmd.Connection.Close()
             End Using
         Catch ex As Exception
             ' Errors are cached too, as AliceBlue, until UpdateStyle or ResetCache.
-            barbe = Color.AliceBlue
+            farbe = Color.AliceBlue
         End Try
 
-        ArtikelFarbeDictionary.Add(ArtNr, barbe)
-        Return barbe
+        ArtikelFarbeDictionary.Add(ArtNr, farbe)
+        Return farbe
     End Function
 
     Public Function FarbeVonStylesheet(style As Object) As Color
-        Dim barbe = Color.FromArgb(253, 253, 253)
+        Dim farbe = Color.FromArgb(253, 253, 253)
         Try
             ' Numbers are read as ARGB. Values outside Integer, DBNull and text all keep the
             ' near-white default.
             If IsNumeric(style) Then
-                barbe = Color.FromArgb(CInt(style))
+                farbe = Color.FromArgb(CInt(style))
                 'Hack wegen alten Farben - auf Weis stellen
-                If barbe.ToArgb = 0 Then
-                    barbe = Color.White
+                If farbe.ToArgb = 0 Then
+                    farbe = Color.White
                 End If
             End If
         Catch ex As Exception
         End Try
-        Return barbe
+        Return farbe
     End Function
 
     Public Sub UpdateStyle(typ As String, artnr As Integer, clr As Color)

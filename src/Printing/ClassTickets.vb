@@ -200,7 +200,7 @@ Public Class ClassTickets
     ''' A preview leaves out the signature lines and OPEN_CASSA.
     ''' </summary>
     Public Sub printCashClose(ByVal workingSession_Id$, ByVal preview As Boolean, ByVal ID$)
-        Dim toPrint = SqlNumber(workingSession_Id)
+        Dim sessionId = SqlNumber(workingSession_Id)
         Dim toPrintHead = ""
         toPrintHead = printTicketHead("*")
         toPrintHead += "------------------------------------------" & vbCrLf
@@ -211,21 +211,21 @@ Public Class ClassTickets
         End If
         toPrintHead += Center(t("ID: ", 0) & ID) & LF
         toPrintHead += "------------------------------------------" & vbCrLf
-        toPrintHead += t("A) Stake       :   ", 30) + SqlToText("select right('        ' & format(round(StakeAmount,2),'0.00') ,9) from locWorkingSession where Id=" & toPrint, 50)
-        toPrintHead += t("   Tickets     :   ", 30) + SqlToText("select right('        ' & sum(TicketsSold),9) from locWorkingSession where Id=" & toPrint, 50)
-        toPrintHead += t("   Tips        :   ", 30) + SqlToText("select right('        ' & sum(TipsSold),9) from locWorkingSession where Id=" & toPrint, 50)
-        toPrintHead += t("B) Cancel      :   ", 30) + SqlToText("select right('        ' & format(round(CancelAmount,2),'0.00') ,9) from locWorkingSession where Id=" & toPrint, 50)
-        toPrintHead += t("C) Payment     :   ", 30) + SqlToText("select right('        ' & format(round(PayOutAmount,2),'0.00') ,9) from locWorkingSession where Id=" & toPrint, 50)
-        toPrintHead += t("   Open        :   ", 30) + SqlToText("select right('        ' & format(round(OpenAmount,2),'0.00') ,9) from locWorkingSession where Id=" & toPrint, 50)
-        toPrintHead += t("   Win         :   ", 30) + SqlToText("select right('        ' & format(round(WinAmount,2),'0.00') ,9) from locWorkingSession where Id=" & toPrint, 50)
-        toPrintHead += t("F) Tax         :   ", 30) + SqlToText("select right('        ' & format(round(TaxAmount,2),'0.00') ,9) from locWorkingSession where Id=" & toPrint, 50)
+        toPrintHead += t("A) Stake       :   ", 30) + SqlToText("select right('        ' & format(round(StakeAmount,2),'0.00') ,9) from locWorkingSession where Id=" & sessionId, 50)
+        toPrintHead += t("   Tickets     :   ", 30) + SqlToText("select right('        ' & sum(TicketsSold),9) from locWorkingSession where Id=" & sessionId, 50)
+        toPrintHead += t("   Tips        :   ", 30) + SqlToText("select right('        ' & sum(TipsSold),9) from locWorkingSession where Id=" & sessionId, 50)
+        toPrintHead += t("B) Cancel      :   ", 30) + SqlToText("select right('        ' & format(round(CancelAmount,2),'0.00') ,9) from locWorkingSession where Id=" & sessionId, 50)
+        toPrintHead += t("C) Payment     :   ", 30) + SqlToText("select right('        ' & format(round(PayOutAmount,2),'0.00') ,9) from locWorkingSession where Id=" & sessionId, 50)
+        toPrintHead += t("   Open        :   ", 30) + SqlToText("select right('        ' & format(round(OpenAmount,2),'0.00') ,9) from locWorkingSession where Id=" & sessionId, 50)
+        toPrintHead += t("   Win         :   ", 30) + SqlToText("select right('        ' & format(round(WinAmount,2),'0.00') ,9) from locWorkingSession where Id=" & sessionId, 50)
+        toPrintHead += t("F) Tax         :   ", 30) + SqlToText("select right('        ' & format(round(TaxAmount,2),'0.00') ,9) from locWorkingSession where Id=" & sessionId, 50)
         ' The till balance comes from locCashRegister, not from the session.
         toPrintHead += t("I) Cassa       :   ", 30) + SqlToText("select right('        ' & format(round(Saldo,2),'0.00') ,9) from locCashRegister", 50)
         toPrintHead += "------------------------------------------" & vbCrLf
         toPrintHead += t("Printed:         ", 0) + SqlToText("select now() from locVars", 1)
         If Not preview Then
             toPrintHead += "------------------------------------------" + vbCrLf
-            toPrintHead += t("Operator:        ", 0) + SqlToText("select Firstname & ' ' & Lastname from locOperator, locWorkingSession where locWorkingSession.Operator_Id=locOperator.Id and locWorkingSession.ID=" & toPrint, 50) + LF
+            toPrintHead += t("Operator:        ", 0) + SqlToText("select Firstname & ' ' & Lastname from locOperator, locWorkingSession where locWorkingSession.Operator_Id=locOperator.Id and locWorkingSession.ID=" & sessionId, 50) + LF
             toPrintHead += t("Closing Operator:___________________", 0) + vbCrLf + vbCrLf
             toPrintHead += "------------------------------------------" + vbCrLf
             toPrintHead += vbCrLf
