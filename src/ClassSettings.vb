@@ -20,7 +20,7 @@ Public Class ClassSettings
     ''' relative to the current directory.
     ''' </summary>
     Public Shared Function GetFileName() As String
-        Dim allArgs = Environment.GetCommandLineArgs.ToArray
+        Dim allArgs = Environment.GetCommandLineArgs
         For Each arg In allArgs
             If arg.StartsWith("configfile") Then
                 Return arg.Split("=")(1)
@@ -35,7 +35,7 @@ Public Class ClassSettings
     End Function
 
     Public Shared Function GetDataPath() As String
-        Dim allArgs = Environment.GetCommandLineArgs.ToArray
+        Dim allArgs = Environment.GetCommandLineArgs
         For Each arg In allArgs
             ' Any argument starting with "data", such as "database=x", also matches here.
             If arg.StartsWith("data") Then

@@ -86,15 +86,13 @@ Public Class IntraSellKunden
         ' Ort.
         Ort = Replace(Ort, "'", "")
         Ort = Replace(Ort, Chr(34), "")
-        Dim ORTstripped = Ort
         PLZ = Left(PLZ, 16)
         Dim sql = "SELECT IDNR FROM grPLZ where Land=@Land AND PLZ=@PLZ AND Ort=@ORT"
         Dim cmd = New MySqlCommand(sql)
         cmd.Parameters.AddWithValue("Land", Land)
         cmd.Parameters.AddWithValue("PLZ", PLZ)
-        cmd.Parameters.AddWithValue("ORT", ORTstripped)
-        Dim ret = FirstRow(cmd)
-        Return ret
+        cmd.Parameters.AddWithValue("ORT", Ort)
+        Return FirstRow(cmd)
     End Function
 
     Shared Sub GetPLZMitPrompt(Land As Integer, Ort As String, PLZ As String, Optional PromptNeuePLZ As Boolean = False)
@@ -140,7 +138,7 @@ Public Class IntraSellKunden
                 Dim newPlzIdNr As String = LandPraefix & " " & PLZ
                 If IsNumeric(cnt) Then
                     If cnt = "0" Then cnt = ""
-                    newPlzIdNr = LandPraefix & " " & PLZ & CStr(cnt)
+                    newPlzIdNr = LandPraefix & " " & PLZ & cnt
                 End If
                 newTxt = String.Format("INSERT INTO grPLZ (IDNR, PLZ , Ort, Land) values ('{0}', '{1}', '{2}', {3})", MySqlHelper.EscapeString(newPlzIdNr), MySqlHelper.EscapeString(PLZ), MySqlHelper.EscapeString(Ort), Land)
             Else
@@ -194,7 +192,7 @@ Public Class IntraSellKunden
                 Throw New Exception("Die Kundengruppe " & Gruppe & " hat keine freie Nummern mehr. Öffnen Sie die Maske Kundengruppe und konfigurieren Sie die Gruppe entsprechend.")
             End If
 
-            GetNewKundenNummer = CInt(NextNr)
+            GetNewKundenNummer = NextNr
 
         Catch ex As Exception
             Throw ex

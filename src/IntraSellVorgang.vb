@@ -217,7 +217,7 @@ Public Class IntraSellVorgang
         Dim strVorher As String
         ' The origin marker is type followed by number, e.g. "AU" and 1234 give "AU1234".
         ' ConvertFromTo writes this into Woher.
-        strVorher = VorgangTypVon & CStr(VorgangNummerVon)
+        strVorher = VorgangTypVon & VorgangNummerVon
 
         Dim sql = "SELECT Nummer FROM buchVorgang WHERE Typ=@Typ and woher=@Woher"
         Dim cmd As New MySql.Data.MySqlClient.MySqlCommand(sql)
@@ -248,7 +248,7 @@ Public Class IntraSellVorgang
             End If
 
             Dim strVorher As String
-            strVorher = VorgangTypVon & CStr(VorgangNummerVon)
+            strVorher = VorgangTypVon & VorgangNummerVon
             Dim KundenNr As Integer
 
             Dim sql As String = "select Kundnr from buchVorgang where nummer =" & VorgangNummerVon & " and Typ=@TypVon"
@@ -268,7 +268,7 @@ Public Class IntraSellVorgang
 
             ' The number is taken from the numbering for NewKundNr, not for the source customer.
             Dim NewVorgangNummer = GetNewVorgangNummer(VorgangTypNach, NewKundNr)
-            Dim strWohin As String = VorgangTypNach & CStr(NewVorgangNummer)
+            Dim strWohin As String = VorgangTypNach & NewVorgangNummer
             Dim strVorzeichen As String = ""
             If isStorno Then
                 ' This is prefixed to column names inside the SELECT, e.g. Summe 100 is copied as
@@ -452,9 +452,7 @@ Public Class IntraSellVorgang
             cmdKreis.Connection = CurrentDB
             dt1 = OpenRecordsetInMemory(cmdKreis)
             If dt1.Rows.Count > 0 Then
-                Dim iResult As Integer
-                iResult = CInt(dt1.Rows(0)("Nummer"))
-                Return iResult + 1
+                Return CInt(dt1.Rows(0)("Nummer")) + 1
             Else
                 Return KreisVon
             End If

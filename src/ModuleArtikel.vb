@@ -144,8 +144,7 @@ Public Module ModuleArtikel
         ' rebuild.
         If ArtikelDict.Count = 0 Then BuildArtikelCache()
         If ArtikelDict.ContainsKey(ArtNr) Then
-            Dim result As Object = ArtikelDict(ArtNr)(columnName)
-            Return result
+            Return ArtikelDict(ArtNr)(columnName)
         End If
         ' Callers reading typed columns get this string for unknown products.
         Return "n/a"
@@ -285,7 +284,7 @@ Public Module ModuleArtikel
             dlg.Title = "Bitte Produkt Bild wählen"
             If dlg.ShowDialog() <> DialogResult.OK Then Exit Sub
 
-            Dim photo As String = dlg.FileName.ToString
+            Dim photo As String = dlg.FileName
             Dim artnr As Integer = 0
             Try
                 ' Any failure to read ArtNr is taken as an unsaved product, after the dialog has
