@@ -96,7 +96,7 @@ Public Class JetSqliteCommand
     End Function
 
     ''' <summary>
-    ''' The index of the operand's far end, from the & at index at, walking in direction step.
+    ''' The index of the operand's far end, from the & at index at, walking in direction stepBy.
     ''' </summary>
     Private Shared Function OperandEnd(tks As List(Of String), at As Integer, stepBy As Integer) As Integer
         Dim depth = 0
